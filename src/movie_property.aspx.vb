@@ -35,6 +35,8 @@ Public Class movie_property
     Protected WithEvents txt_movie_title As System.Web.UI.WebControls.TextBox
     Protected WithEvents lbl_movie_id As System.Web.UI.WebControls.Label
     Protected WithEvents txt_movie_id As System.Web.UI.WebControls.TextBox
+    Protected WithEvents cv_movie_id As System.Web.UI.WebControls.CustomValidator
+    Protected WithEvents cv_director_id As System.Web.UI.WebControls.CustomValidator
 
     'メモ: 以下のプレースホルダ宣言は Web フォーム デザイナで必要です。
     '削除および移動しないでください。
@@ -143,7 +145,7 @@ Public Class movie_property
     ''' <summary>
     ''' Only new movies are checked. In edit mode the ID is not editable, so the value stays valid.
     ''' </summary>
-    Private Sub cv_movie_id_ServerValidate(ByVal source As System.Object, ByVal args As System.Web.UI.WebControls.ServerValidateEventArgs)
+    Private Sub cv_movie_id_ServerValidate(ByVal source As System.Object, ByVal args As System.Web.UI.WebControls.ServerValidateEventArgs) Handles cv_movie_id.ServerValidate
         '映画IDがすでに存在するかをチェック
 
         '新規の場合
@@ -161,7 +163,7 @@ Public Class movie_property
     ''' <summary>
     ''' Checked in both modes, and an unknown ID fails.
     ''' </summary>
-    Private Sub cv_director_id_ServerValidate(ByVal source As System.Object, ByVal args As System.Web.UI.WebControls.ServerValidateEventArgs)
+    Private Sub cv_director_id_ServerValidate(ByVal source As System.Object, ByVal args As System.Web.UI.WebControls.ServerValidateEventArgs) Handles cv_director_id.ServerValidate
         '指定された監督が存在するかをチェック
 
 
