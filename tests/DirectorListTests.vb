@@ -1,0 +1,49 @@
+Imports Xunit
+
+''' <summary>Job 6: the director picker, director_list.aspx.</summary>
+Public Class DirectorListTests
+
+    <Fact>
+    Public Sub OpensOnTheGivenDirectorWithItsNameInTheSearchBox()
+        Dim site As New Browser()
+        site.Open("director_list.aspx?director_id=D02")
+
+        Assert.Equal({New String() {"D02", "小津安二郎"}}, site.Rows())
+        Assert.Equal("小津安二郎", site.Field("txt_director_name"))
+    End Sub
+
+    <Fact>
+    Public Sub SearchesByPartOfAName()
+        Dim site As New Browser()
+        site.Open("director_list.aspx?director_id=D02")
+
+        site.Post("txt_director_name", "宮", "btn_find", "検索")
+        Assert.Equal({"D03"}, site.Column(0))
+
+        site.Post("txt_director_name", "O'Con", "btn_find", "検索")
+        Assert.Equal({"D04"}, site.Column(0))
+    End Sub
+
+    <Fact>
+    Public Sub ClickingAColumnHeaderSortsAndASecondClickReverses()
+        Dim site As New Browser()
+        site.Open("director_list.aspx")
+        site.Post("txt_director_name", "", "btn_find", "検索")
+
+        site.Click("DataGrid1$ctl01$ctl00")
+        Assert.Equal({"D01", "D02", "D03", "D04"}, site.Column(0))
+
+        site.Click("DataGrid1$ctl01$ctl00")
+        Assert.Equal({"D04", "D03", "D02", "D01"}, site.Column(0))
+    End Sub
+
+    <Fact>
+    Public Sub SetHandsTheRowsDirectorBackToTheForm()
+        Dim site As New Browser()
+        site.Open("director_list.aspx?director_id=D04")
+
+        site.Click("DataGrid1$ctl02$lnk_director_id")
+        Assert.Contains("<script>SetDirector('D04','Pat O\u0027Connor')</script>", site.Html)
+    End Sub
+
+End Class
