@@ -1,6 +1,6 @@
 #!/bin/sh
 # Builds the site and starts its servers on this machine: a PostgreSQL cluster of its own with
-# schema.sql loaded, the Mono FastCGI server and nginx.
+# schema.sql loaded, the SQL Server stand-in, the Mono FastCGI server and nginx.
 #   sh start.sh        serves http://127.0.0.1:8089/movie_list.aspx until stopped (Ctrl+C)
 #   sh start.sh test   runs the tests against a new database instead, then stops the servers
 set -e
@@ -11,6 +11,7 @@ export PATH="$top/stubs:$PATH"
 
 # the tests build the site too; nothing is built once the site runs
 if [ "$1" = test ]; then dotnet build "$top/tests"; else dotnet build "$top/src/moviesample.vbproj"; fi
+dotnet build "$top/stubs/SqlServer/SqlServer.vbproj"
 
 # PostgreSQL's own user runs its cluster, in a folder of that user's
 data=/var/lib/postgresql/movie_sample${1:+_$1}
@@ -36,6 +37,7 @@ if [ -n "$new" ]; then
     psql -h 127.0.0.1 -p 54329 -U postgres -q -d movie -v ON_ERROR_STOP=1 -f "$top/schema.sql"
 fi
 
+mono "$top/stubs/SqlServer/bin/SqlServer.exe" "$top/src/Web.config" & pids="$pids $!"
 fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:9009 >"$run/fastcgi.log" 2>&1 & pids="$pids $!"
 cat >"$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
