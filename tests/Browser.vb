@@ -51,7 +51,7 @@ Public Class Browser
         Return Rows().Select(Function(cells) cells(index)).ToArray()
     End Function
 
-    Public Shared Function Attribute(ByVal tag As String, ByVal name As String) As String
+    Private Shared Function Attribute(ByVal tag As String, ByVal name As String) As String
         Dim found As Match = Regex.Match(tag, " " & name & "=""([^""]*)""")
         Return If(found.Success, WebUtility.HtmlDecode(found.Groups(1).Value), Nothing)
     End Function

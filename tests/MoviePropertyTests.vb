@@ -3,10 +3,15 @@ Imports Xunit
 ''' <summary>Jobs 2 to 5: the movie form, movie_property.aspx. Its movies have no year, so the list's year filters leave them out.</summary>
 Public Class MoviePropertyTests
 
-    Private Function AddMovie(ByVal site As Browser, ByVal id As String, ByVal title As String, ByVal director As String) As String
+    Private Sub AddMovie(ByVal site As Browser, ByVal id As String, ByVal title As String, ByVal director As String)
         site.Open("movie_property.aspx")
-        Return site.Post("txt_movie_id", id, "txt_movie_title", title, "txt_director_id", director, "btn_update", "更新")
-    End Function
+        site.Post("txt_movie_id", id, "txt_movie_title", title, "txt_director_id", director, "btn_update", "更新")
+    End Sub
+
+    Private Sub DeleteMovie(ByVal site As Browser, ByVal id As String)
+        site.Open("movie_property.aspx?movie_id=" & id)
+        site.Post("btn_delete", "削除")
+    End Sub
 
     <Fact>
     Public Sub AddingAMovieStoresItAndGivesAnEmptyFormBack()
@@ -17,8 +22,7 @@ Public Class MoviePropertyTests
             site.Open("movie_list.aspx")
             Assert.Contains(New String() {"T01", "用心棒", "", "", "黒澤明"}, site.Rows())
         Finally
-            site.Open("movie_property.aspx?movie_id=T01")
-            site.Post("btn_delete", "削除")
+            DeleteMovie(site, "T01")
         End Try
     End Sub
 
@@ -50,8 +54,7 @@ Public Class MoviePropertyTests
             site.Post("txt_movie_title", "麦秋", "txt_director_id", "D02", "txt_number", "300", "btn_update", "更新")
             Assert.Contains(New String() {"T03", "麦秋", "", "300", "小津安二郎"}, site.Rows())
         Finally
-            site.Open("movie_property.aspx?movie_id=T03")
-            site.Post("btn_delete", "削除")
+            DeleteMovie(site, "T03")
         End Try
     End Sub
 
@@ -59,9 +62,8 @@ Public Class MoviePropertyTests
     Public Sub DeletingRemovesTheMovieAndReturnsToTheList()
         Dim site As New Browser()
         AddMovie(site, "T04", "夢", "D01")
-        site.Open("movie_property.aspx?movie_id=T04")
 
-        site.Post("btn_delete", "削除")
+        DeleteMovie(site, "T04")
         Assert.Contains("M01", site.Column(0))
         Assert.DoesNotContain("T04", site.Column(0))
     End Sub
