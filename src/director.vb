@@ -58,9 +58,9 @@ Public Class DirectorOracle
             ' Appending "" turns a Nothing argument into an empty string before binding.
             cm.Parameters.Add(New OracleParameter("director_id", director_id & ""))
 
-            ' ExecuteScalar gives Nothing when no row matches. Nothing <> "" is False, so a
-            ' missing director and an empty name both return "該当なし".
-            Dim director_name As String = CType(cm.ExecuteScalar, String)
+            ' ExecuteScalar gives Nothing when no row matches and DBNull for a NULL name. Convert.ToString
+            ' turns both into "", so a missing director and an empty name both return "該当なし".
+            Dim director_name As String = Convert.ToString(cm.ExecuteScalar)
             If director_name <> "" Then
                 Return director_name
             Else
@@ -149,7 +149,7 @@ Public Class DirectorSqlServer
             cm = New SqlCommand(sql, cn)
             cm.Parameters.Add(New SqlParameter("@director_id", director_id & ""))
 
-            Dim director_name As String = CType(cm.ExecuteScalar, String)
+            Dim director_name As String = Convert.ToString(cm.ExecuteScalar)
             If director_name <> "" Then
                 Return director_name
             Else

@@ -76,7 +76,7 @@ Public Class director_list
         If sort <> "" Then
 
             '同じソート条件が指定された時
-            If dv.Sort.IndexOf("ASC") > 0 Then
+            If dv.Sort.StartsWith(sort & " ") And dv.Sort.IndexOf("ASC") > 0 Then
 
                 '逆順に設定
                 dv.Sort = sort & " DESC"
@@ -106,12 +106,16 @@ Public Class director_list
 
     ''' <summary>
     ''' Doubling single quotes keeps the typed name inside the quoted LIKE literal, so O'Hara
-    ''' becomes '%O''Hara%'. Empty text gives '%%' and lists every director.
+    ''' becomes '%O''Hara%'. Brackets around [, ], * and % make them match as themselves, so 5*
+    ''' becomes '%5[*]%'. Empty text gives '%%' and lists every director.
     ''' </summary>
     Private Sub btn_find_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_find.Click
 
         '検索条件をビューステートに設定
-        ViewState("RowFilter") = " 名前 like '%" & txt_director_name.Text.Replace("'", "''") & "%'"
+        ViewState("RowFilter") = " 名前 like '%" & System.Text.RegularExpressions.Regex.Replace(txt_director_name.Text.Replace("'", "''"), "[\[\]*%]", "[$0]") & "%'"
+
+        ' The new filter can give fewer pages, so the list starts again at its first page.
+        DataGrid1.CurrentPageIndex = 0
 
         '監督リストの作成
         make_director_list()

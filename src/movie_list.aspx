@@ -8,8 +8,10 @@
 <form id="Form1" method="post" runat="server">
   公開年 <asp:TextBox id="txt_year_from" runat="server" Columns="4" /> ～ <asp:TextBox id="txt_year_to" runat="server" Columns="4" />
   <asp:Button id="btn_find" runat="server" Text="検索" />
-  <asp:Button id="btn_new" runat="server" Text="新規" />
-  <asp:Button id="btn_close" runat="server" Text="閉じる" />
+  <asp:Button id="btn_new" runat="server" Text="新規" CausesValidation="False" />
+  <asp:Button id="btn_close" runat="server" Text="閉じる" CausesValidation="False" />
+  <asp:CompareValidator id="cv_year_from" runat="server" ControlToValidate="txt_year_from" Operator="DataTypeCheck" Type="Integer" ErrorMessage="公開年は数字で入力してください" Display="Dynamic" />
+  <asp:CompareValidator id="cv_year_to" runat="server" ControlToValidate="txt_year_to" Operator="DataTypeCheck" Type="Integer" ErrorMessage="公開年は数字で入力してください" Display="Dynamic" />
   <asp:DataGrid id="DataGrid1" runat="server" AutoGenerateColumns="False" AllowSorting="True" AllowPaging="True">
     <Columns>
       <asp:HyperLinkColumn HeaderText="映画ID" DataTextField="映画ID" DataNavigateUrlField="映画ID" DataNavigateUrlFormatString="movie_property.aspx?movie_id={0}" SortExpression="映画ID" />

@@ -65,7 +65,7 @@ Public Class moive_list
         If sort <> "" Then
 
             '同じソート条件が指定された時
-            If dv.Sort.IndexOf("ASC") > 0 Then
+            If dv.Sort.StartsWith(sort & " ") And dv.Sort.IndexOf("ASC") > 0 Then
 
                 '逆順に設定
                 dv.Sort = sort & " DESC"
@@ -95,6 +95,9 @@ Public Class moive_list
     Private Sub btn_find_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_find.Click
         'users入力で映画リストを作成
 
+        ' A year box that holds no whole number keeps the list and the stored filter as they were.
+        If Not IsValid Then Exit Sub
+
         Dim wk As String = ""
 
         '下限の年が指定された時
@@ -118,6 +121,9 @@ Public Class moive_list
 
         'フィルター情報をセッションに保存
         Session.Add("RowFilter", wk)
+
+        ' The new filter can give fewer pages, so the list starts again at its first page.
+        DataGrid1.CurrentPageIndex = 0
 
         '映画リストを作成
         make_movie_list()

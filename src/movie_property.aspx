@@ -30,11 +30,13 @@ function openDirectorList() {
       <input type="button" value="監督一覧" onclick="openDirectorList()" />
       <asp:Label id="lbl_director_name" runat="server" />
       <asp:CustomValidator id="cv_director_id" runat="server" ErrorMessage="この監督は存在しません" /></td></tr>
-    <tr><td>公開年</td><td><asp:TextBox id="txt_year" runat="server" /></td></tr>
-    <tr><td>動員数</td><td><asp:TextBox id="txt_number" runat="server" /></td></tr>
+    <tr><td>公開年</td><td><asp:TextBox id="txt_year" runat="server" />
+      <asp:CompareValidator id="cv_year" runat="server" ControlToValidate="txt_year" Operator="DataTypeCheck" Type="Integer" ErrorMessage="数字で入力してください" /></td></tr>
+    <tr><td>動員数</td><td><asp:TextBox id="txt_number" runat="server" />
+      <asp:CompareValidator id="cv_number" runat="server" ControlToValidate="txt_number" Operator="DataTypeCheck" Type="Integer" ErrorMessage="数字で入力してください" /></td></tr>
   </table>
   <asp:Button id="btn_update" runat="server" Text="更新" />
-  <asp:Button id="btn_delete" runat="server" Text="削除" />
+  <asp:Button id="btn_delete" runat="server" Text="削除" CausesValidation="False" />
   <asp:Button id="btn_cancel" runat="server" Text="キャンセル" CausesValidation="False" />
 </form>
 </body>

@@ -29,6 +29,40 @@ Public Class MovieListTests
     End Sub
 
     <Fact>
+    Public Sub YearFilterRefusesTextThatIsNotAYear()
+        Dim site As New Browser()
+        site.Open("movie_list.aspx")
+
+        site.Post("txt_year_from", "abc", "btn_find", "検索")
+        Assert.Contains("公開年は数字で入力してください", site.Html)
+        Assert.Equal("M01 M02 M03 M04", String.Join(" ", site.Column(0).OrderBy(Function(id) id)))
+
+        site.Open("movie_list.aspx")
+        Assert.Equal("M01 M02 M03 M04", String.Join(" ", site.Column(0).OrderBy(Function(id) id)))
+    End Sub
+
+    <Fact>
+    Public Sub ASearchFromALaterPageShowsTheFirstPageOfItsResult()
+        Dim movie As New MovieSqlServer()
+        For i As Integer = 1 To 7
+            movie.InsertSql("L0" & i, "l" & i, "D01", "1970", "1")
+        Next
+        Try
+            Dim site As New Browser()
+            site.Open("movie_list.aspx")
+            site.Click("DataGrid1$ctl13$ctl01")
+            Assert.Equal(1, site.Rows().Count)
+
+            site.Post("txt_year_from", "1954", "txt_year_to", "1954", "btn_find", "検索")
+            Assert.Equal({"M01"}, site.Column(0))
+        Finally
+            For i As Integer = 1 To 7
+                movie.DeleteSql("L0" & i)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ClickingAColumnHeaderSortsAndASecondClickReverses()
         Dim site As New Browser()
         site.Open("movie_list.aspx")

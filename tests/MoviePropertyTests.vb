@@ -27,7 +27,7 @@ Public Class MoviePropertyTests
     End Sub
 
     <Fact>
-    Public Sub AddingIsRefusedForAnExistingMovieOrAnUnknownDirector()
+    Public Sub AddingIsRefusedForAnExistingMovieAnUnknownDirectorOrAYearThatIsNotANumber()
         Dim site As New Browser()
         AddMovie(site, "M01", "別の映画", "D01")
         Assert.Contains("この映画IDはすでに存在します", site.Html)
@@ -36,6 +36,10 @@ Public Class MoviePropertyTests
         AddMovie(site, "T02", "別の映画", "D99")
         Assert.Contains("この監督は存在しません", site.Html)
         Assert.DoesNotContain("この映画IDはすでに存在します", site.Html)
+
+        site.Open("movie_property.aspx")
+        site.Post("txt_movie_id", "T02", "txt_movie_title", "別の映画", "txt_director_id", "D01", "txt_year", "昭和", "btn_update", "更新")
+        Assert.Contains("数字で入力してください", site.Html)
         site.Open("movie_list.aspx")
         Assert.DoesNotContain("T02", site.Column(0))
     End Sub
