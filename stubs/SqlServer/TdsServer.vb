@@ -217,8 +217,7 @@ Module TdsServer
                     Next
                     count += 1
                 Loop
-            End If
-            If reader.FieldCount = 0 Then
+            Else
                 reader.Close()
                 count = reader.RecordsAffected
             End If
