@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" Codebehind="movie_list.aspx.vb" Inherits="movie_sample.moive_list" %>
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="movie_list.aspx.vb" Inherits="movie_sample.movie_list" %>
 <html>
 <head>
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8" />

@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 ''' Movie list. The year filter lives in Session, so it survives going to the edit form and back.
 ''' The sort lives in ViewState and resets on each fresh request.
 ''' </summary>
-Public Class moive_list
+Public Class movie_list
     Inherits System.Web.UI.Page
 
     ' MovieOracleのインスタンスを作成
