@@ -93,7 +93,7 @@ Public Class movie_list
     ''' &lt;= 2000". One bound gives one comparison, and both empty stores "" and lists every movie.
     ''' </summary>
     Private Sub btn_find_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_find.Click
-        'users入力で映画リストを作成
+        'ユーザー入力で映画リストを作成
 
         ' A year box that holds no whole number keeps the list and the stored filter as they were.
         If Not IsValid Then Exit Sub
