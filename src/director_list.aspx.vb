@@ -43,7 +43,7 @@ Public Class director_list
         '初期表示時のみ監督リストを作成
         If IsPostBack = False Then
             'クエリ情報から初期表示時の情報を取得
-            Dim director_id As Object = Request.QueryString("director_id")
+            Dim director_id As String = Request.QueryString("director_id")
 
             'RowFilter情報をビューステートに保存
             ViewState("RowFilter") = " 監督ID = '" + director_id + "'"
