@@ -128,8 +128,8 @@ Module TdsServer
             command.CommandText = Encoding.Unicode.GetString(r.ReadBytes(message.Length))
         Else
             done = &HFF
-            Dim procedureName As Integer = r.ReadUInt16()
-            r.ReadBytes(If(procedureName = &HFFFF, 2, procedureName * 2) + 2)
+            Dim procedureNameLength As Integer = r.ReadUInt16()
+            r.ReadBytes(If(procedureNameLength = &HFFFF, 2, procedureNameLength * 2) + 2)
             Dim index As Integer = 0
             Do While r.BaseStream.Position < message.Length
                 Dim name As String = Encoding.Unicode.GetString(r.ReadBytes(r.ReadByte() * 2))
