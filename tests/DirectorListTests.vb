@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Job 6: the director picker, director_list.aspx.</summary>
+''' <summary>The director picker, director_list.aspx.</summary>
 Public Class DirectorListTests
 
     <Fact>

@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Job 1: the movie list, movie_list.aspx, over the schema's movies.</summary>
+''' <summary>The movie list, movie_list.aspx, over the schema's movies.</summary>
 Public Class MovieListTests
 
     <Fact>

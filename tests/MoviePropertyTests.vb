@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Jobs 2 to 5: the movie form, movie_property.aspx. Its movies have no year, so the list's year filters leave them out.</summary>
+''' <summary>The movie form, movie_property.aspx. Its movies have no year, so the list's year filters leave them out.</summary>
 Public Class MoviePropertyTests
 
     Private Sub AddMovie(ByVal site As Browser, ByVal id As String, ByVal title As String, ByVal director As String)

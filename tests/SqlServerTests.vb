@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Job 7: the SQL Server data classes, through the stand-in server in stubs/.</summary>
+''' <summary>The SQL Server data classes, through the stand-in server in stubs/.</summary>
 Public Class SqlServerTests
 
     <Fact>
